@@ -85,6 +85,18 @@ Public Class Geometry
         End If
         Return 0
     End Function
+    ''' <summary>
+    ''' True when either end lies in the rectangle or the segment meets one of its four edges.
+    ''' </summary>
+    Public Shared Function isIntersect(ByVal line As X_Line, ByVal rect As RectangleF) As Boolean ' 直线与矩形是否相交
+        If rect.Contains(line.SPoint) Or rect.Contains(line.EPoint) Then Return True
+        Dim edges() As X_Line = {New X_Line(rect.Left, rect.Top, rect.Right, rect.Top), New X_Line(rect.Right, rect.Top, rect.Right, rect.Bottom),
+                                 New X_Line(rect.Right, rect.Bottom, rect.Left, rect.Bottom), New X_Line(rect.Left, rect.Bottom, rect.Left, rect.Top)}
+        For Each edge As X_Line In edges
+            If isIntersect(line, edge) <> 0 Then Return True
+        Next
+        Return False
+    End Function
     Public Shared Function isIntersect2(ByVal line1 As X_Line, ByVal line2 As X_Line) As Boolean ' 直线是否相交
         Dim d1 As Integer = CrossProduct(line1, line2.SPoint)
         Dim d2 As Integer = CrossProduct(line1, line2.EPoint)

@@ -271,9 +271,9 @@ Public Class J_LineS : Inherits BaseShape
     Public Overrides Function FindVertexPt(ByVal pot As PointF) As System.Nullable(Of PointF)
         Dim Pt As Object = Nothing
         For I As Integer = 0 To PointS.Count - 1
-            ' This takes the first vertex in list order within 100 by GetLeng, not the closest
+            ' This takes the first vertex in list order within 100 by GetLength, not the closest
             ' one.
-            If GetLeng(pot, PointS(I)) <= 100 Then
+            If Geometry.GetLength(pot, PointS(I)) <= 100 Then
                 Pt = PointS(I)
                 Exit For
             End If
@@ -292,7 +292,7 @@ Public Class J_LineS : Inherits BaseShape
         ' This needs at least one segment, which means two points, or ls(0) throws.
         Dim Pt = ls(0)
         For i As Integer = 1 To ls.Count - 1
-            If Distance(pot, Pt) > Distance(pot, ls(i)) Then
+            If Geometry.GetLength(pot, Pt) > Geometry.GetLength(pot, ls(i)) Then
                 Pt = ls(i)
             End If
         Next i

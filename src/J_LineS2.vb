@@ -111,6 +111,15 @@ Public Class J_LineS2
             Return R
         End Get
     End Property
+    Public ReadOnly Property PointArray(Optional ByVal Z As Single = 1.0F) As PointF()
+        Get
+            Dim Arr(Controls.Count - 1) As PointF
+            For I As Integer = 0 To Controls.Count - 1
+                Arr(I) = New PointF(PointS(I).X * Z, PointS(I).Y * Z)
+            Next
+            Return Arr
+        End Get
+    End Property
     Public Sub Offset(ByVal x As Single, ByVal y As Single)
         For i = 0 To Controls.Count - 1
             Dim nx = PointS(i).X + x
@@ -228,9 +237,9 @@ Public Class J_LineS2
     Public Overrides Function FindVertexPt(pot As PointF) As Nullable(Of PointF)
         Dim R As Object = Nothing
         For i = 0 To Controls.Count - 1
-            ' Returns the first vertex in list order within 100 by GetLeng, not necessarily the
+            ' Returns the first vertex in list order within 100 by GetLength, not necessarily the
             ' closest. A boxed Object is used so that no match returns Nothing.
-            If GetLeng(pot, PointS(i).Point) <= 100 Then
+            If Geometry.GetLength(pot, PointS(i).Point) <= 100 Then
                 R = PointS(i).Point
                 Exit For
             End If
@@ -247,7 +256,7 @@ Public Class J_LineS2
         ' Needs at least two points; otherwise there is no segment and a_Pt(0) throws.
         Dim R As PointF = a_Pt(0)
         For i = 1 To a_Pt.Count - 1
-            If Distance(pot, R) > Distance(pot, a_Pt(i)) Then
+            If Geometry.GetLength(pot, R) > Geometry.GetLength(pot, a_Pt(i)) Then
                 R = a_Pt(i)
             End If
         Next

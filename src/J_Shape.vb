@@ -348,6 +348,11 @@ Public Class J_Line
         Me.Line = L
     End Sub
 
+    Sub New(pt1 As PointF, pt2 As PointF)
+        MyBase.New()
+        Me.Line = New X_Line(pt1, pt2)
+    End Sub
+
     Public Property X1() As Single
         Get
             Return Line.X1
