@@ -166,12 +166,13 @@ Public Class Geometry
 
     ''' <summary>
     ''' Takes the midpoints of chords p1-p2 and p2-p3, turns the lines through them with Rotation90
-    ''' and returns where they meet. Nothing is returned when isIntersect reports 0.
+    ''' and returns where they meet. Nothing is returned for collinear points, where isIntersect
+    ''' reports 2.
     ''' </summary>
     Public Shared Function GetCenter(ByVal p1 As PointF, ByVal p2 As PointF, ByVal p3 As PointF) As PointF?
         Dim m1, m2 As PointF
         Dim L1, L2 As X_Line
-        If isIntersect(New X_Line(p1, p2), New X_Line(p2, p3)) <> 0 Then
+        If isIntersect(New X_Line(p1, p2), New X_Line(p2, p3)) = 1 Then
             m1 = New PointF((p1.X + p2.X) / 2, (p1.Y + p2.Y) / 2)
             m2 = New PointF((p2.X + p3.X) / 2, (p2.Y + p3.Y) / 2)
             L1 = (New X_Line(m1, p2)).Rotation90
@@ -184,15 +185,15 @@ Public Class Geometry
     Public Shared Function GetArclength(ByVal p1 As PointF, ByVal p2 As PointF, ByVal p3 As PointF) As Single
         Dim c As PointF? = GetCenter(p1, p2, p3)
         If c IsNot Nothing Then
-            Dim aa As Double = (New X_Line(c, p1)).Angle
-            Dim cc As Double = (New X_Line(c, p2)).Angle
-            Dim bb As Double = (New X_Line(c, p3)).Angle
+            Dim aa As Double = (New X_Line(c.Value, p1)).Angle
+            Dim cc As Double = (New X_Line(c.Value, p2)).Angle
+            Dim bb As Double = (New X_Line(c.Value, p3)).Angle
             ' The span runs from the smallest to the largest of the three angles, whatever their
             ' order along the arc.
             Dim arcangle As Double = Math.Abs(Math.Max(aa, Math.Max(bb, cc)) - Math.Min(aa, Math.Min(bb, cc)))
             ' Radius times angle is an arc length only if Angle is in radians; radius 10 and a
             ' span of π/2 give about 15.71.
-            Return (New X_Line(c, p1)).Length * arcangle
+            Return (New X_Line(c.Value, p1)).Length * arcangle
         Else
             Return 0
         End If
