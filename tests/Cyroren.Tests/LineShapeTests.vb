@@ -130,22 +130,27 @@ Public Class LineShapeTests
         Next
     End Sub
 
-    <Fact>
-    Public Sub PolylinePicking()
-        Dim S As New J_LineS(New Single() {0, 0, 50, 0, 50, 50, 0, 50})
+    ''' <summary>Picking on the open square (0,0) (50,0) (50,50) (0,50), closed by close, then hidden.</summary>
+    Private Shared Sub AssertSquarePicking(ByVal S As BaseShape, ByVal close As Action)
         Dim nearClosingEdge As New RectangleF(-1, 20, 2, 2)
         Assert.False(S.IntersectsWith(nearClosingEdge))
-        S.Closed = True
+        close()
         Assert.True(S.IntersectsWith(nearClosingEdge))
         Assert.True(S.SurroundedBy(New RectangleF(-1, -1, 52, 52)))
         Assert.False(S.SurroundedBy(New RectangleF(-1, -1, 20, 52)))
         Assert.Equal(New PointF(0, 0), S.FindVertexPt(New PointF(49, 1)))
         Assert.Null(S.FindVertexPt(New PointF(500, 500)))
         Assert.Equal(New PointF(0, 25), S.FindMiddlePt(New PointF(-3, 20)))
-        Assert.Equal(New PointF(50, 50), S.FindPoint(New RectangleF(45, 45, 10, 10)))
         Assert.Null(S.FindPoint(New RectangleF(20, 20, 10, 10)))
         S.Show = DisplayMode.Hidden
         Assert.False(S.IntersectsWith(nearClosingEdge))
+    End Sub
+
+    <Fact>
+    Public Sub PolylinePicking()
+        Dim S As New J_LineS(New Single() {0, 0, 50, 0, 50, 50, 0, 50})
+        AssertSquarePicking(S, Sub() S.Closed = True)
+        Assert.Equal(New PointF(50, 50), S.FindPoint(New RectangleF(45, 45, 10, 10)))
     End Sub
 
     <Fact>
@@ -220,23 +225,13 @@ Public Class LineShapeTests
     <Fact>
     Public Sub VertexPolylinePickingAndQueries()
         Dim S As New J_LineS2(New Single() {0, 0, 50, 0, 50, 50, 0, 50})
-        Dim nearClosingEdge As New RectangleF(-1, 20, 2, 2)
-        Assert.False(S.IntersectsWith(nearClosingEdge))
-        S.Closed = True
-        Assert.True(S.IntersectsWith(nearClosingEdge))
-        Assert.True(S.SurroundedBy(New RectangleF(-1, -1, 52, 52)))
-        Assert.False(S.SurroundedBy(New RectangleF(-1, -1, 20, 52)))
-        Assert.Equal(New PointF(0, 0), S.FindVertexPt(New PointF(49, 1)))
-        Assert.Null(S.FindVertexPt(New PointF(500, 500)))
-        Assert.Equal(New PointF(0, 25), S.FindMiddlePt(New PointF(-3, 20)))
         Assert.Same(S(2), S.FindPoint(New RectangleF(45, 45, 10, 10)))
         Assert.True(S.isIntersect(New J_LineS(New Single() {25, 25, 75, 25})))
         Assert.False(S.isIntersect(New J_LineS(New Single() {60, 5, 70, 5})))
         Assert.Equal(New PointF(25, 0), S.LineIntersect(New X_Line(25, -5, 25, 5)))
         Assert.Null(S.LineIntersect(New X_Line(60, -5, 60, 5)))
         Assert.Equal(New PointF(50, 5), S.LineIntersect2(New X_Line(-5, 5, -4, 5)))
-        S.Show = DisplayMode.Hidden
-        Assert.False(S.IntersectsWith(nearClosingEdge))
+        AssertSquarePicking(S, Sub() S.Closed = True)
     End Sub
 
     <Fact>
