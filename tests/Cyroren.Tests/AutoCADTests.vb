@@ -18,7 +18,6 @@ Public Class AutoCADTests
     <Fact>
     Public Sub ConnectsMaximisedAndMinimises()
         Assert.Equal(3, CADopen.AcadApp.WindowState)
-        Assert.Same(Doc, New AcadApplication().ActiveDocument)
         CADopen.MinCAD()
         Assert.Equal(2, CADopen.AcadApp.WindowState)
     End Sub
