@@ -30,6 +30,9 @@ Public Class ComboBoxEx
         ' Drawing goes to a buffer of the item's size and is copied once, which avoids flicker.
         Dim graphicsBuffer As BufferedGraphics = bufferedGraphicsContext.Allocate(e.Graphics, e.Bounds)
         Dim g As Graphics = graphicsBuffer.Graphics
+        ' Mono's buffer Graphics starts at the buffer's own corner, so shift it by the item bounds as .NET does.
+        g.ResetTransform()
+        g.TranslateTransform(-e.Bounds.X, -e.Bounds.Y)
 
         '清空背景色
         g.FillRectangle(New SolidBrush(Color.FromArgb(&HFF, &HFF, &HFF)), e.Bounds)

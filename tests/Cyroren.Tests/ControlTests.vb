@@ -15,12 +15,14 @@ Public Class ControlTests
 
     Private Const Focused As DrawItemState = DrawItemState.Selected Or DrawItemState.Focus Or DrawItemState.NoAccelerator Or DrawItemState.NoFocusRect
 
+    ' Drawn at the second row's bounds, as an opened list draws every row below the first; the
+    ' bitmap returned is that row alone.
     Private Shared Function Item(ByVal draw As Action(Of DrawItemEventArgs), ByVal index As Integer, ByVal state As DrawItemState) As Bitmap
-        Dim bmp As New Bitmap(100, 22)
+        Dim bmp As New Bitmap(100, 44)
         Using g = Graphics.FromImage(bmp)
-            draw(New DrawItemEventArgs(g, New Font("DejaVu Sans", 9), New Rectangle(0, 0, 100, 22), index, state, Color.Blue, Color.White))
+            draw(New DrawItemEventArgs(g, New Font("DejaVu Sans", 9), New Rectangle(0, 22, 100, 22), index, state, Color.Blue, Color.White))
         End Using
-        Return bmp
+        Return bmp.Clone(New Rectangle(0, 22, 100, 22), bmp.PixelFormat)
     End Function
 
     <Fact>
