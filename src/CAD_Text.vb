@@ -226,6 +226,7 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         ' would inherit any leftover transform.
         g.ScaleTransform(1, -1)
         g.TranslateTransform(-x, -y)
+        pen.Dispose()
 
     End Sub
     '------------------------------------------------------------------------------
@@ -247,7 +248,8 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         control.Font = New Font(FontName, Height * cad.ZoomNum)
         Dim g As Graphics = control.CreateGraphics
         ' The trailing space and the extra 5 pixels leave room for the caret.
-        Dim s As SizeF = g.MeasureString(control.Text + " ", New Font(FontName, Height * cad.ZoomNum))
+        Dim s As SizeF = g.MeasureString(control.Text + " ", control.Font)
+        g.Dispose()
         ' *****************************
         Dim p As PointF = cad.GetFromPoint(InsertionPoint.X, InsertionPoint.Y)
         Dim c As Single = 0
@@ -285,6 +287,7 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         '文本计算获取矩形大小
         Dim g As Graphics = t.CreateGraphics
         Dim s As SizeF = g.MeasureString(t.Text + " ", t.Font)
+        g.Dispose()
         ' *****************************
         t.Width = CInt(s.Width + 5)
         t.Height = CInt(s.Height)
@@ -319,14 +322,16 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         s3 = If(Lay = "", "", "(command ""LAYER""""S""""" + Lay + """ """")")
         '------------------------------------------------------------------------------
         BAD = Sharedsub.LispColor(PenColor)
-        ' Placeholders are positional: {3} is Height, {4} the text, {5} da and {8},{9} the point,
-        ' so reordering the arguments shifts every one of them.
-        s = "{1}{2}(command ""style"" ""标注"" """" {3} 1 0 ""n"" ""n"" ""n"")" +
+        ' Placeholders are positional: {3} is Height, {4} the text, {5} the angle in degrees, {6}
+        ' and {7} the horizontal and vertical justification codes (DXF 72 and 73, anchored at the
+        ' text's point) and {8},{9} the point, so reordering the arguments shifts every one of them.
+        s = "{0}{1}{2}(command ""style"" ""标注"" """" {3} 1 0 ""n"" ""n"" ""n"")" +
             "(setvar ""TEXTSTYLE"" ""标注"") (setvar ""TEXTEVAL"" 1)(setvar ""TEXTSIZE"" {3})" +
             "(command ""style"" ""标注"" ""CS"" {3} 1 0 """" ""n"" ""n"")" +
-            "(command ""text"" ""S"" ""标注"" (list {8},{9}) {3} ""{4}"" ""{5}"") "
+            "(command ""text"" ""S"" ""标注"" (list {8},{9}) {3} ""{4}"" ""{5}"") " +
+            "(setq Txt_Ent (entget (entlast)))(entmod (subst (cons 72 {6}) (assoc 72 Txt_Ent) (subst (cons 73 {7}) (assoc 73 Txt_Ent) (subst (cons 11 (cdr (assoc 10 Txt_Ent))) (assoc 11 Txt_Ent) Txt_Ent))))"
 
-        Return String.Format(s, s2, s3, BAD, Height, Text, da, Format(0), A, x, y)
+        Return String.Format(CultureInfo.InvariantCulture, s, s2, s3, BAD, Height, Text, (360 - ObliqueAngle) Mod 360, Format(0), A, x, y)
     End Function
 
     Public Delegate Sub EndDrawText(ByVal serder As Object, ByVal g As Graphics, ByVal zoom As Single)

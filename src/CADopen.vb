@@ -37,7 +37,7 @@ Public Class CADopen
         ' %%d and the \U+ codes are AutoCAD text codes for these characters.
         Pattern = Pattern.Replace("°", "%%d")
         Pattern = Pattern.Replace("≤", "{\U+2264}")
-        Pattern = Pattern.Replace("÷", "{\U+00BD}")
+        Pattern = Pattern.Replace("÷", "{\U+00F7}")
         Return Pattern
     End Function
 
@@ -83,7 +83,7 @@ Public Class CADopen
         If V > 0 Then
             '文本宽度
             txtxs.ScaleFactor = V
-            txtxs.ObliqueAngle = pointf
+            txtxs.ObliqueAngle = 0
         End If
         Return txtxs
     End Function

@@ -188,9 +188,10 @@ Public Class Geometry
             Dim aa As Double = (New X_Line(c.Value, p1)).Angle
             Dim cc As Double = (New X_Line(c.Value, p2)).Angle
             Dim bb As Double = (New X_Line(c.Value, p3)).Angle
-            ' The span runs from the smallest to the largest of the three angles, whatever their
-            ' order along the arc.
-            Dim arcangle As Double = Math.Abs(Math.Max(aa, Math.Max(bb, cc)) - Math.Min(aa, Math.Min(bb, cc)))
+            ' The span is the sweep from p1 to p3 that passes p2: counter-clockwise, or the rest of
+            ' the circle when p2 lies beyond p3 that way.
+            Dim arcangle As Double = (bb - aa + 2 * Math.PI) Mod (2 * Math.PI)
+            If (cc - aa + 2 * Math.PI) Mod (2 * Math.PI) > arcangle Then arcangle = 2 * Math.PI - arcangle
             ' Radius times angle is an arc length only if Angle is in radians; radius 10 and a
             ' span of π/2 give about 15.71.
             Return (New X_Line(c.Value, p1)).Length * arcangle

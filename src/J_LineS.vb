@@ -14,12 +14,12 @@ Public Class J_LineS : Inherits BaseShape
             Dim S As String = "<Shape Weight=""{0}"" Closed=""{1}"" Layer=""{2}"" PenColor=""{3}"">{4}</Shape>" _
              : Dim Str As String = ""
             For I As Integer = 0 To PointS.Count - 1
-                ' Coordinates are written with String.Format in the current culture and read back
-                ' with Val.
-                Str &= String.Format("<Point X=""{0}"" Y=""{1}"" />", PointS(I).X, PointS(I).Y)
+                ' Coordinates are written with String.Format in the invariant culture, as Val reads
+                ' them back.
+                Str &= String.Format(CultureInfo.InvariantCulture, "<Point X=""{0}"" Y=""{1}"" />", PointS(I).X, PointS(I).Y)
             Next
 
-            XMLstring = String.Format(S, Weight, Val(_Closed), Layer, Sharedsub.ToHtml(PenColor), Str)
+            XMLstring = String.Format(CultureInfo.InvariantCulture, S, Weight, Val(_Closed), Layer, Sharedsub.ToHtml(PenColor), Str)
         End Get
     End Property
 
@@ -205,7 +205,9 @@ Public Class J_LineS : Inherits BaseShape
         With Me
             Select Case Show
                 Case DisplayMode.Solid
-                    Draw2(g, zoom, New Pen(.PenColor, (.Weight) * zoom))
+                    Using Pn As New Pen(.PenColor, (.Weight) * zoom)
+                        Draw2(g, zoom, Pn)
+                    End Using
                 Case DisplayMode.None
                 Case DisplayMode.Dashed
                     Dim Pn As New Pen(PenColor, Weight * zoom) : Pn.DashStyle = DashStyle.Solid
@@ -387,7 +389,7 @@ Public Class J_LineS : Inherits BaseShape
     Public Function Lisp(nx As Single, ny As Single, Optional ByVal Lay As String = "") As String
         If PointS.Count < 2 Then Return ""
         If Lay <> "" Then Lay = "0 ""_laytrans"" """ & Lay & """ """""
-        Dim S As String = "(command ""_pline"" {0} ""_c"" {1} {2} ""_c"" )"
+        Dim S As String = "(command ""_pline"" {0} ""_c"" {1} {2} ""_c"" {3})"
         Dim SPt As String = "{0},{1} "
 
         Dim P5 As String = Sharedsub.LispColor(PenColor)
@@ -395,11 +397,11 @@ Public Class J_LineS : Inherits BaseShape
         Dim P2 = PointS.Count + If(_Closed, 1, 0)
         Dim P3 As String = ""
         For Each Pt As PointF In PointS
-            P3 &= String.Format(SPt, Pt.X + nx, Pt.Y + ny, Weight)
+            P3 &= String.Format(CultureInfo.InvariantCulture, SPt, Pt.X + nx, Pt.Y + ny, Weight)
         Next
 
         If _Closed Then
-            P3 &= String.Format(SPt, PointS(0).X + nx, PointS(0).Y + ny, Weight)
+            P3 &= String.Format(CultureInfo.InvariantCulture, SPt, PointS(0).X + nx, PointS(0).Y + ny, Weight)
         End If
         S = String.Format(S, P5, P2, P3, Lay)
         Lisp = S
@@ -408,8 +410,8 @@ Public Class J_LineS : Inherits BaseShape
         Dim S As String = "(progn (command ""_pline"" {0} ""_c"") (setq Hat_Pts (entlast)))"
         Dim gs As String = ""
         For Each Pt As PointF In PointS
-            ' Coordinates are shifted by nx, ny and joined with current-culture number formatting.
-            gs &= "" & Pt.X + nx & "," & Pt.Y + ny & " "
+            ' Coordinates are shifted by nx, ny and joined with invariant-culture number formatting.
+            gs &= String.Format(CultureInfo.InvariantCulture, "{0},{1} ", Pt.X + nx, Pt.Y + ny)
         Next
         S = S.Replace("{0}", gs)
         S = S.Replace("{1}", PointS.Count)

@@ -154,7 +154,9 @@ Public Class J_LineS2
         ' StraightFrame and Hidden draw nothing.
         Select Case Show
             Case CADDraw.DisplayMode.RealMode
-                Draw2(g, zoom, New Pen(PenColor, Weight * zoom))
+                Using newPen As New Pen(PenColor, Weight * zoom)
+                    Draw2(g, zoom, newPen)
+                End Using
             Case CADDraw.DisplayMode.StraightFrame
             Case CADDraw.DisplayMode.Cross_sectional
                 Dim newPen As System.Drawing.Pen, BlackPen As System.Drawing.Pen
@@ -326,16 +328,16 @@ Public Class J_LineS2
         ' Shapes with fewer than two points export an empty string.
         If controls.Count<=1 then Return ""
         If Lay <> "" Then Lay = "(setq Layer_Name " + Chr(34) + Lay + Chr(34)+")"
-        Dim A As String = "(Setvar_4 [#Col] [#lnn] [#Layer_Name] [#Sung] [#Weig] [#Memo])"
-        Dim B As String = "(Pline 2[p] 0.0 0.0 0.0 [#Wid] j1)"
+        Dim A As String = "(Setvar_4 {0} {1} {3} [#Sung] [#Weig] [#Memo]){2}"
+        Dim B As String = "(Pline 2 {0},{1} 0.0 0.0 0.0 {2} j1)"
         Dim color = Sharedsub.LispColor(Me.PenColor)
         ' A closed shape exports one more point, because its first vertex is repeated at the end.
         Dim linN = controls.Count + If(_Closed, 1, 0)
         Dim _Wid As String = ""
         For Each pt As C_PointF In controls
-            _Wid += String.Format(B, pt.X + nx, pt.Y + ny, Me.Weight)
+            _Wid += String.Format(CultureInfo.InvariantCulture, B, pt.X + nx, pt.Y + ny, Me.Weight)
         Next
-        If _Closed then _Wid += String.Format(B, (Me.PointS(0).X + nx), (Me.PointS(0).Y + ny), Me.Weight)
+        If _Closed then _Wid += String.Format(CultureInfo.InvariantCulture, B, (Me.PointS(0).X + nx), (Me.PointS(0).Y + ny), Me.Weight)
         A = String.Format(A, color, linn, _Wid, Lay)
         Return A
     End Function
@@ -346,7 +348,7 @@ Public Class J_LineS2
         For Each pt As C_PointF In Me.controls
             ' Each vertex becomes " x,y", shifted by nx and ny. The closing point is not repeated
             ' here.
-            T_loop &= " " & (pt.X + nx) & "," & (pt.Y + ny) & ""
+            T_loop &= String.Format(CultureInfo.InvariantCulture, " {0},{1}", pt.X + nx, pt.Y + ny)
         Next
         ret = ret.Replace("[#hatch]", T_loop)
         ret = ret.Replace("[#Wid]", controls.Count)

@@ -453,6 +453,7 @@ Public Class J_Line
                 ' A width of 0 draws one pixel wide at any zoom.
                 Dim pen = New Pen(PenColor, 0.0)
                 g.DrawLine(pen, X1 * zoom, Y1 * zoom, X2 * zoom, Y2 * zoom)
+                pen.Dispose()
             Case CadApplication.CADDraw.DisplayMode.hFocusOn
             Case CadApplication.CADDraw.DisplayMode.kShowInFocus
                 Dim pen = New Pen(PenColor, 3.0)
@@ -531,7 +532,7 @@ Public Class J_Line
                                "(vlax-3d-point (list {2} {3})) ) {4} {5}" & vbCrLf
         If Lay <> "" Then Lay = "(vlax-put (car(vlax-safearray->list(vlax-variant-value *last-ent*))) 'layer " & Chr(34) & Lay & Chr(34) & " )"
         Dim Color = Sharedsub.LispColor(PenColor)
-        sx = String.Format(sx, X1 + nx, Y1 + ny, X2 + nx, Y2 + ny, Color, Lay)
+        sx = String.Format(CultureInfo.InvariantCulture, sx, X1 + nx, Y1 + ny, X2 + nx, Y2 + ny, Color, Lay)
         Return (sx)
     End Function
 

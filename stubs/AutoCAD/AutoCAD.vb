@@ -75,7 +75,7 @@ Public Class AcadText
     Public Property InsertionPoint As Double()
     Public Property Height As Double
     Public Property ScaleFactor As Double = 1
-    Public Property ObliqueAngle As Object = 0
+    Public Property ObliqueAngle As Double
 End Class
 
 Public Class AcadLWPolyline

@@ -12,7 +12,7 @@ Public Class AutoCADTests
     <Fact>
     Public Sub TextCodes()
         Assert.Equal("a&b<c{}", CADopen.转符("a&b<c{}"))
-        Assert.Equal("30%%d {\U+2264}5{\U+00BD}", CADopen.转符2("30°&≤5÷"))
+        Assert.Equal("30%%d {\U+2264}5{\U+00F7}", CADopen.转符2("30°&≤5÷"))
     End Sub
 
     <Fact>
@@ -31,6 +31,7 @@ Public Class AutoCADTests
         Assert.Equal(3.5, t.Height)
         Assert.Equal(1, t.Color)
         Assert.Equal(2.0, t.ScaleFactor)
+        Assert.Equal(0.0, CADopen.AcadDrawText("B2", 0, 0, 1).ObliqueAngle)
         Assert.Equal(1.0, CADopen.AcadDrawText("B2", 0, 0, 1, 3, 0).ScaleFactor)
     End Sub
 

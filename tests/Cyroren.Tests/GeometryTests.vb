@@ -48,6 +48,7 @@ Public Class GeometryTests
         Assert.Equal(0, c.Value.X, 3)
         Assert.Equal(0, c.Value.Y, 3)
         Assert.Equal(10 * Math.PI, Geometry.GetArclength(New PointF(10, 0), New PointF(0, 10), New PointF(-10, 0)), 3)
+        Assert.Equal(10 * Math.PI, Geometry.GetArclength(New PointF(0, 10), New PointF(10, 0), New PointF(0, -10)), 3)
         Assert.Null(Geometry.GetCenter(New PointF(0, 0), New PointF(1, 1), New PointF(2, 2)))
         Assert.Equal(0.0F, Geometry.GetArclength(New PointF(0, 0), New PointF(1, 1), New PointF(2, 2)))
     End Sub

@@ -63,6 +63,7 @@ Public Class LineShapeTests
         Assert.Equal("(vla-addline *ms* (vlax-3d-point (list 11 22)) (vlax-3d-point (list 13 24)) ) (setvar ""CECOLOR"" ""RGB:255,0,0"") " &
                      "(vlax-put (car(vlax-safearray->list(vlax-variant-value *last-ent*))) 'layer ""L1"" )" & vbCrLf, L.Lisp(10, 20, "L1"))
         Assert.EndsWith(""") " & vbCrLf, L.Lisp(0, 0))
+        Assert.StartsWith("(vla-addline *ms* (vlax-3d-point (list 1.5 2.5))", InCulture("de-DE", Function() L.Lisp(0.5, 0.5)))
     End Sub
 
     <Fact>
@@ -83,11 +84,11 @@ Public Class LineShapeTests
 
     <Fact>
     Public Sub PolylineXmlRoundTrip()
-        Dim S As New J_LineS(New Single() {0, 0, 10, 0, 10, 10, 0, 0}) With {.Layer = "WALL", .PenColor = Color.FromArgb(1, 2, 3), .Weight = 3}
-        Dim B As New J_LineS(Node(S.XMLstring))
+        Dim S As New J_LineS(New Single() {0, 0, 10.5, 0, 10, 10, 0, 0}) With {.Layer = "WALL", .PenColor = Color.FromArgb(1, 2, 3), .Weight = 1.5}
+        Dim B As New J_LineS(Node(InCulture("de-DE", Function() S.XMLstring)))
         Assert.True(B.Closed)
         Assert.Equal(S.PointS, B.PointS)
-        Assert.Equal(3.0F, B.Weight)
+        Assert.Equal(1.5F, B.Weight)
         Assert.Equal("WALL", B.Layer)
         Assert.True(Same(S.PenColor, B.PenColor))
         Assert.False(New J_LineS(Node("<Shape Closed=""0""><Point X=""1""/></Shape>")).Closed)
@@ -172,8 +173,10 @@ Public Class LineShapeTests
     <Fact>
     Public Sub PolylineLisp()
         Dim Sq As New J_LineS(New Single() {0, 0, 10, 0, 10, 10, 0, 10, 0, 0})
-        Assert.Equal("(command ""_pline"" (setvar ""CECOLOR"" ""RGB:255,255,255"") ""_c"" 5 1,2 11,2 11,12 1,12 1,2  ""_c"" )", Sq.Lisp(1, 2, "A"))
-        Assert.Equal("(progn (command ""_pline"" 1,2 11,2 11,12 1,12  ""_c"") (setq Hat_Pts (entlast)))", Sq.Hatch_Lisp(1, 2))
+        Assert.Equal("(command ""_pline"" (setvar ""CECOLOR"" ""RGB:255,255,255"") ""_c"" 5 1.5,2 11.5,2 11.5,12 1.5,12 1.5,2  ""_c"" 0 ""_laytrans"" ""A"" """")",
+                     InCulture("de-DE", Function() Sq.Lisp(1.5, 2, "A")))
+        Assert.EndsWith("""_c"" )", Sq.Lisp(1, 2))
+        Assert.Equal("(progn (command ""_pline"" 1.5,2 11.5,2 11.5,12 1.5,12  ""_c"") (setq Hat_Pts (entlast)))", InCulture("de-DE", Function() Sq.Hatch_Lisp(1.5, 2)))
         Assert.Equal("", New J_LineS(New Single() {0, 0}).Lisp(0, 0))
     End Sub
 
@@ -237,7 +240,11 @@ Public Class LineShapeTests
     <Fact>
     Public Sub VertexPolylineHatchLisp()
         Dim S As New J_LineS2(New Single() {0, 0, 10, 0, 10, 10})
-        Assert.Equal("(COMMAND_S 1  1,2 11,2 11,12 0 3 1)", S.Hatch_Lisp(1, 2))
+        Assert.Equal("(COMMAND_S 1  1.5,2 11.5,2 11.5,12 0 3 1)", InCulture("de-DE", Function() S.Hatch_Lisp(1.5, 2)))
+        S.Closed = True
+        Assert.Equal("(Setvar_4 (setvar ""CECOLOR"" ""RGB:255,255,255"") 4 (setq Layer_Name ""L1"") [#Sung] [#Weig] [#Memo])" &
+                     "(Pline 2 1.5,2 0.0 0.0 0.0 1 j1)(Pline 2 11.5,2 0.0 0.0 0.0 1 j1)(Pline 2 11.5,12 0.0 0.0 0.0 1 j1)(Pline 2 1.5,2 0.0 0.0 0.0 1 j1)",
+                     InCulture("de-DE", Function() S.Lisp(1.5, 2, "L1")))
         Assert.Equal("", New J_LineS2(New Single() {0, 0}).Lisp(0, 0))
     End Sub
 End Class

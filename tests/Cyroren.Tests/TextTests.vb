@@ -133,7 +133,15 @@ Public Class TextTests
         Dim T As New CAD_Text("HI", 10) With {.PenColor = Color.Red, .InsertionPoint = New PointF(1, 2)}
         Dim s = T.Lisp(0, 0, "", "L1")
         Assert.StartsWith("(command ""LAYER""""S""""L1"" """")(setvar ""CECOLOR"" ""RGB:255,0,0"")(command ""style"" ""标注"" """" 10 1 0", s)
-        Assert.Contains(",-8) 10 ""HI"" """, s)
+        Assert.Contains(",-8) 10 ""HI"" ""0"") ", s)
+        Assert.Contains("(cons 72 0) (assoc 72 Txt_Ent) (subst (cons 73 0)", s)
+        T.ObliqueAngle = 90
+        T.Format = {2, 1}
+        T.Height = 2.5
+        s = InCulture("de-DE", Function() T.Lisp(0, 0, "T1", "L1"))
+        Assert.StartsWith("(command ""LAYER""""T""""T1"" """")(command ""LAYER""""S""""L1""", s)
+        Assert.Contains("(list -1.5,2) 2.5 ""HI"" ""270"")", s)
+        Assert.Contains("(cons 72 2) (assoc 72 Txt_Ent) (subst (cons 73 2)", s)
     End Sub
 
     <Fact>
