@@ -9,7 +9,7 @@ Module Program
         Dim text As New CAD_Text("Double-click to edit", 16, 0, "DejaVu Sans") With {.InsertionPoint = New PointF(20, 250)}
         canvas.Shapes.Add(New J_Line(New PointF(20, 20), New PointF(380, 20)))
         canvas.Shapes.Add(New J_LineS(New Single() {40, 60, 160, 60, 160, 180, 40, 180, 40, 60}) With {.PenColor = Color.Yellow, .Weight = 2})
-        canvas.Shapes.Add(New J_LineS2(New Single() {220, 60, 370, 100, 300, 190}) With {.PenColor = Color.Cyan, .Weight = 2, .Show = DisplayMode.Three_dimensional})
+        canvas.Shapes.Add(New J_LineS2(New Single() {220, 60, 370, 100, 300, 190}) With {.PenColor = Color.Cyan, .Weight = 2, .Show = DisplayMode.Hide_Upper})
         canvas.Shapes.Add(text)
         AddHandler text.onSetText, Sub(o) canvas.Invalidate()
         AddHandler canvas.DoubleClick,

@@ -204,12 +204,12 @@ Public Class J_LineS : Inherits BaseShape
     Public Overrides Sub Draw(ByVal g As Graphics, ByVal zoom As Single, Optional ByVal Black As Boolean = False)
         With Me
             Select Case Show
-                Case DisplayMode.Solid
+                Case DisplayMode.显示
                     Using Pn As New Pen(.PenColor, (.Weight) * zoom)
                         Draw2(g, zoom, Pn)
                     End Using
-                Case DisplayMode.None
-                Case DisplayMode.Dashed
+                Case DisplayMode.隐藏
+                Case DisplayMode.选中
                     Dim Pn As New Pen(PenColor, Weight * zoom) : Pn.DashStyle = DashStyle.Solid
                     Draw2(g, zoom, Pn)
                     ' Dash lengths are multiples of pen width, so {3,3} on this 1-pixel pen gives
@@ -220,7 +220,7 @@ Public Class J_LineS : Inherits BaseShape
 
                     Pn.Dispose()
                     Gx.Dispose()
-                Case DisplayMode.Dashed2
+                Case DisplayMode.Hide_Upper
                     Dim Pn As New Pen(PenColor, Weight * zoom) : Pn.DashStyle = DashStyle.Solid
                     Draw2(g, zoom, Pn)
                     ' Here the dashes scale with the half-weight pen width.
@@ -230,7 +230,7 @@ Public Class J_LineS : Inherits BaseShape
 
                     Pn.Dispose()
                     Gx.Dispose()
-                Case DisplayMode.Ruled
+                Case DisplayMode.Hide_Lower
                     Dim Pn As New Pen(PenColor, Weight * zoom) : Pn.DashStyle = DashStyle.Solid
                     Draw2(g, zoom, Pn)
                     Dim Gx As New Pen(Color.Black, Weight / 2 * zoom) : Gx.DashStyle = DashStyle.Custom
@@ -247,7 +247,7 @@ Public Class J_LineS : Inherits BaseShape
     Public Overrides Function IntersectsWith(ByVal rect As System.Drawing.RectangleF) As Boolean
         IntersectsWith = False
         ' Hidden shapes are never picked by rectangle selection.
-        If Me.Show = DisplayMode.Hidden Then Exit Function
+        If Me.Show = DisplayMode.不显示 Then Exit Function
         If PointS.Count < 2 Then Exit Function
         For I As Integer = 0 To PointS.Count - 2
             Dim Ln As New J_Line(PointS(I), PointS(I + 1))

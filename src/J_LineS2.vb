@@ -151,14 +151,14 @@ Public Class J_LineS2
     End Sub
 
     Public Overrides Sub Draw(ByVal g As System.Drawing.Graphics, ByVal zoom As Single, Optional ByVal Black As Boolean = False)
-        ' StraightFrame and Hidden draw nothing.
+        ' 隐藏 and 不显示 draw nothing.
         Select Case Show
-            Case CADDraw.DisplayMode.RealMode
+            Case CADDraw.DisplayMode.显示
                 Using newPen As New Pen(PenColor, Weight * zoom)
                     Draw2(g, zoom, newPen)
                 End Using
-            Case CADDraw.DisplayMode.StraightFrame
-            Case CADDraw.DisplayMode.Cross_sectional
+            Case CADDraw.DisplayMode.隐藏
+            Case CADDraw.DisplayMode.选中
                 Dim newPen As System.Drawing.Pen, BlackPen As System.Drawing.Pen
                 newPen = New System.Drawing.Pen(PenColor, Weight * zoom)
                 newPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Solid
@@ -172,7 +172,7 @@ Public Class J_LineS2
                 Draw2(g, zoom, BlackPen)
                 newPen.Dispose()
                 BlackPen.Dispose()
-            Case CADDraw.DisplayMode.Three_dimensional
+            Case CADDraw.DisplayMode.Hide_Upper
                 Dim newPen As System.Drawing.Pen, BlackPen As System.Drawing.Pen
                 newPen = New System.Drawing.Pen(PenColor, Weight * zoom)
                 newPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Solid
@@ -190,7 +190,7 @@ Public Class J_LineS2
                     pt.Show = Show
                     pt.Draw(g, zoom)
                 Next
-            Case CADDraw.DisplayMode.Wireframe
+            Case CADDraw.DisplayMode.Hide_Lower
                 Dim newPen As System.Drawing.Pen, BlackPen As System.Drawing.Pen
                 newPen = New System.Drawing.Pen(PenColor, Weight * zoom)
                 newPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Solid
@@ -202,7 +202,7 @@ Public Class J_LineS2
                 Draw2(g, zoom, BlackPen)
                 newPen.Dispose()
                 BlackPen.Dispose()
-            Case CADDraw.DisplayMode.Hidden
+            Case CADDraw.DisplayMode.不显示
 
         End Select
 
@@ -211,7 +211,7 @@ Public Class J_LineS2
         Dim R As Boolean = False
         ' Hidden shapes never report a hit. The closing segment is tested only when no open
         ' segment hit.
-        If Show <> CADDraw.DisplayMode.Hidden Then
+        If Show <> CADDraw.DisplayMode.不显示 Then
             If Count > 1 Then
                 For i = 0 To Count - 2
                     Dim L As New J_Line(PointS(i).Point, PointS(i + 1).Point)

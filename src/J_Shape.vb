@@ -447,15 +447,15 @@ Public Class J_Line
     End Function
 
     Public Overrides Sub Draw(g As Graphics, zoom As Single, Optional Black As Boolean = False)
-        ' hFocusOn, and any DisplayMode not listed here such as lHide_Both, draws nothing.
+        ' 隐藏, and any DisplayMode not listed here such as 不显示, draws nothing.
         Select Case Show
-            Case CadApplication.CADDraw.DisplayMode.eShow
+            Case CadApplication.CADDraw.DisplayMode.显示
                 ' A width of 0 draws one pixel wide at any zoom.
                 Dim pen = New Pen(PenColor, 0.0)
                 g.DrawLine(pen, X1 * zoom, Y1 * zoom, X2 * zoom, Y2 * zoom)
                 pen.Dispose()
-            Case CadApplication.CADDraw.DisplayMode.hFocusOn
-            Case CadApplication.CADDraw.DisplayMode.kShowInFocus
+            Case CadApplication.CADDraw.DisplayMode.隐藏
+            Case CadApplication.CADDraw.DisplayMode.选中
                 Dim pen = New Pen(PenColor, 3.0)
                 pen.DashStyle = Drawing2D.DashStyle.Solid
                 g.DrawLine(pen, X1 * zoom, Y1 * zoom, X2 * zoom, Y2 * zoom)
@@ -467,13 +467,13 @@ Public Class J_Line
                 g.DrawLine(pen2, X1 * zoom, Y1 * zoom, X2 * zoom, Y2 * zoom)
                 pen.Dispose()
                 pen2.Dispose()
-            Case CadApplication.CADDraw.DisplayMode.jHide_Upper
+            Case CadApplication.CADDraw.DisplayMode.Hide_Upper
                 Dim pen = New Pen(Color.White, 1.0)
                 pen.DashStyle = Drawing2D.DashStyle.Custom
                 pen.DashPattern = {3.0, 3.0}
                 g.DrawLine(pen, X1 * zoom, Y1 * zoom, X2 * zoom, Y2 * zoom)
                 pen.Dispose()
-            Case CadApplication.CADDraw.DisplayMode.iHide_Lower
+            Case CadApplication.CADDraw.DisplayMode.Hide_Lower
                 Dim pen = New Pen(Color.White, 1.0)
                 pen.DashStyle = Drawing2D.DashStyle.Custom
                 pen.DashPattern = {3.0, 3.0}
@@ -485,7 +485,7 @@ Public Class J_Line
     Public Overrides Function IntersectsWith(rect As RectangleF) As Boolean
         ' Lines hidden on both sides cannot be picked by rectangle; SurroundedBy has no such
         ' check.
-        If Show = CadApplication.CADDraw.DisplayMode.lHide_Both Then Return False
+        If Show = CadApplication.CADDraw.DisplayMode.不显示 Then Return False
         Return Geometry.isIntersect(Me.Line, rect)
     End Function
     Public Overrides Function SurroundedBy(rect As RectangleF) As Boolean

@@ -3,32 +3,16 @@ Imports System.Drawing.Drawing2D
 Namespace Global.CadApplication.CADDraw
 
     ''' <summary>
-    ''' How a shape is shown. The shape files name the same states under four sets of names, so each
-    ''' state is declared once and the other names stand as aliases of it.
+    ''' How a shape is shown.
     ''' </summary>
     Public Enum DisplayMode
         显示 = 0 '正常绘制
-        eShow = 显示
-        Solid = 显示
-        RealMode = 显示
         隐藏 = 1 '不绘制，仍可选取
-        hFocusOn = 隐藏
-        None = 隐藏
-        StraightFrame = 隐藏
         选中 = 2 '选中，黑色虚线压在线上
-        kShowInFocus = 选中
-        Dashed = 选中
-        Cross_sectional = 选中
         修改 = 3 '文字编辑中
-        jHide_Upper = 4
-        Dashed2 = jHide_Upper
-        Three_dimensional = jHide_Upper
-        iHide_Lower = 5
-        Ruled = iHide_Lower
-        Wireframe = iHide_Lower
+        Hide_Upper = 4
+        Hide_Lower = 5
         不显示 = 6 '既不绘制也不选取
-        lHide_Both = 不显示
-        Hidden = 不显示
     End Enum
 
     ''' <summary>

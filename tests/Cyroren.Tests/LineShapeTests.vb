@@ -23,17 +23,17 @@ Public Class LineShapeTests
         Dim L As New J_Line(New PointF(2, 10), New PointF(18, 10)) With {.PenColor = Color.Red}
         Assert.True(Same(Color.Red, Render(L).GetPixel(10, 10)))
         Assert.True(Same(Color.Red, Render(L, 2).GetPixel(20, 20)))
-        L.Show = DisplayMode.kShowInFocus
+        L.Show = DisplayMode.选中
         Dim bmp = Render(L)
         Assert.True(Count(bmp, Color.Red) > 16 And Same(Color.Red, bmp.GetPixel(10, 11)))
         Assert.Contains(Enumerable.Range(2, 16), Function(x) Same(Color.Black, bmp.GetPixel(x, 10)))
-        For Each m In {DisplayMode.jHide_Upper, DisplayMode.iHide_Lower}
+        For Each m In {DisplayMode.Hide_Upper, DisplayMode.Hide_Lower}
             L.Show = m
             bmp = Render(L)
             Assert.InRange(Count(bmp, Color.White), 4, 12)
             Assert.Equal(0, Count(bmp, Color.Red))
         Next
-        For Each m In {DisplayMode.hFocusOn, DisplayMode.lHide_Both}
+        For Each m In {DisplayMode.隐藏, DisplayMode.不显示}
             L.Show = m
             Assert.Equal(40 * 40, Count(Render(L), Color.Black))
         Next
@@ -53,7 +53,7 @@ Public Class LineShapeTests
         L.Move(1, 2)
         L.Offset(1, 1)
         Assert.Equal(New X_Line(2, 3, 12, 3), L.Line)
-        L.Show = DisplayMode.lHide_Both
+        L.Show = DisplayMode.不显示
         Assert.False(L.IntersectsWith(New RectangleF(4, 2, 2, 2)))
     End Sub
 
@@ -118,14 +118,14 @@ Public Class LineShapeTests
         S.Closed = True
         Assert.True(Same(Color.Red, Render(S).GetPixel(2, 10)))
         Assert.True(Same(Color.Red, Render(S, 2).GetPixel(4, 20)))
-        For Each m In {DisplayMode.Dashed, DisplayMode.Dashed2, DisplayMode.Ruled}
+        For Each m In {DisplayMode.选中, DisplayMode.Hide_Upper, DisplayMode.Hide_Lower}
             S.Show = m
             S.Weight = 3
             Dim bmp = Render(S)
             Assert.True(Count(bmp, Color.Red) > 0)
             Assert.Contains(Enumerable.Range(3, 13), Function(x) Same(Color.Black, bmp.GetPixel(x, 2)))
         Next
-        For Each m In {DisplayMode.None, DisplayMode.Hidden}
+        For Each m In {DisplayMode.隐藏, DisplayMode.不显示}
             S.Show = m
             Assert.Equal(0, Count(Render(S), Color.Red))
         Next
@@ -143,7 +143,7 @@ Public Class LineShapeTests
         Assert.Null(S.FindVertexPt(New PointF(500, 500)))
         Assert.Equal(New PointF(0, 25), S.FindMiddlePt(New PointF(-3, 20)))
         Assert.Null(S.FindPoint(New RectangleF(20, 20, 10, 10)))
-        S.Show = DisplayMode.Hidden
+        S.Show = DisplayMode.不显示
         Assert.False(S.IntersectsWith(nearClosingEdge))
     End Sub
 
@@ -207,19 +207,19 @@ Public Class LineShapeTests
         Assert.True(Same(Color.Red, Render(S).GetPixel(6, 10)))
         Assert.True(Same(Color.Black, Render(S).GetPixel(8, 8)))
         Assert.True(Same(Color.Red, Render(S, 2).GetPixel(12, 20)))
-        S.Show = DisplayMode.Three_dimensional
+        S.Show = DisplayMode.Hide_Upper
         Dim bmp = Render(S)
         Assert.True(Same(Color.White, bmp.GetPixel(8, 8)))
         Assert.True(Same(Color.White, bmp.GetPixel(0, 8)))
         S.Closed = True
-        S.Show = DisplayMode.RealMode
+        S.Show = DisplayMode.显示
         Assert.True(Same(Color.Red, Render(S).GetPixel(6, 6)))
-        For Each m In {DisplayMode.Cross_sectional, DisplayMode.Wireframe}
+        For Each m In {DisplayMode.选中, DisplayMode.Hide_Lower}
             S.Show = m
             Assert.True(Count(Render(S), Color.Red) > 0)
             Assert.Equal(0, Count(Render(S), Color.White))
         Next
-        For Each m In {DisplayMode.StraightFrame, DisplayMode.Hidden}
+        For Each m In {DisplayMode.隐藏, DisplayMode.不显示}
             S.Show = m
             Assert.Equal(0, Count(Render(S), Color.Red))
         Next
