@@ -188,9 +188,8 @@ Public Class BiaoZhuSB
             Dim reg As String = Key.键(1508)
             If Regex.IsMatch(txt, reg) Then
                 Dim gj As Match = Regex.Match(txt, reg)
-                Dim Gj_Count As String = gj.Value
                 SL = Val(gj.Groups(Key.键(1620)).Value)
-                JB = UCase(gj.Groups(Key.键(1626)).Value.ToUpper)
+                JB = gj.Groups(Key.键(1626)).Value.ToUpper
                 ZJ = Val(gj.Groups(Key.键(1632)).Value)
                 ' Type is only set here. When the group is empty, Type keeps whatever value it had
                 ' before.
@@ -210,7 +209,6 @@ Public Class BiaoZhuSB
             Dim reg As String = Key.键(1650)
             If Regex.IsMatch(txt, reg) Then
                 Dim gj As Match = Regex.Match(txt, reg)
-                Dim Gj_Count As String = gj.Value
                 Type = gj.Groups(Key.键(1770)).Value.ToUpper
                 SL = Val(gj.Groups(Key.键(1776)).Value)
                 JB = gj.Groups(Key.键(1782)).Value.ToUpper

@@ -184,10 +184,6 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         ' ScaleTransform by zoom is applied.
         x = InsertionPoint.X * zoom
         y = InsertionPoint.Y * zoom
-        Dim pen As Pen
-        pen = New Pen(PenColor)
-        pen.Width = Weight
-        pen.DashStyle = PenStyle
         '转换坐标
         g.TranslateTransform(x, y)
         g.ScaleTransform(1, -1)
@@ -226,7 +222,6 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         ' would inherit any leftover transform.
         g.ScaleTransform(1, -1)
         g.TranslateTransform(-x, -y)
-        pen.Dispose()
 
     End Sub
     '------------------------------------------------------------------------------
@@ -311,7 +306,7 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         Dim x, y As Single
         '------------------------------------------------------------------------------
         Dim s, BAD, s2, s3 As String
-        Dim A, B As Integer
+        Dim A As Integer
         ' 360 - ObliqueAngle has the same sine and cosine as -ObliqueAngle, so this equals
         ' CAD_InPoint shifted by (nx, ny).
         x = InsertionPoint.X + nx + Height * Math.Sin(da)

@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports MappingCAD.AppDug
 
 Public Class CADopen
     ''' <summary>

@@ -16,12 +16,6 @@ Public Class ComboBoxEx
 
     Protected Overrides Sub OnDrawItem(e As DrawItemEventArgs)
         '绘制条目的背景
-        Dim len As Integer
-        If Me.DroppedDown = True Then
-            len = Me.Width
-        Else
-            len = Me.Width - 25
-        End If
         ' The frame is inset 3 pixels from the left and shrunk by 5 and 2 pixels, so its border
         ' stays inside the item bounds.
         Dim itemBounds As Rectangle = New Rectangle(3, e.Bounds.Y, e.Bounds.Width - 5, e.Bounds.Height - 2)

@@ -1,5 +1,4 @@
 Imports System.Drawing.Drawing2D
-Imports CadApplication.CADZoom
 Imports CadApplication.CADDraw
 
 <Serializable()>
@@ -11,8 +10,8 @@ Public Class J_LineS : Inherits BaseShape
 
     Public ReadOnly Property XMLstring As String
         Get
-            Dim S As String = "<Shape Weight=""{0}"" Closed=""{1}"" Layer=""{2}"" PenColor=""{3}"">{4}</Shape>" _
-             : Dim Str As String = ""
+            Dim S As String = "<Shape Weight=""{0}"" Closed=""{1}"" Layer=""{2}"" PenColor=""{3}"">{4}</Shape>"
+            Dim Str As String = ""
             For I As Integer = 0 To PointS.Count - 1
                 ' Coordinates are written with String.Format in the invariant culture, as Val reads
                 ' them back.
@@ -72,7 +71,6 @@ Public Class J_LineS : Inherits BaseShape
         MyBase.New()
         PointS = New List(Of PointF)
         If IsArray(p) = False Then Exit Sub
-        Dim cpt(9) As String
         If p.Length > 3 Then
             ' The values alternate X, Y. For example, six values give I = 0 to 2, which makes
             ' three points.
@@ -397,11 +395,11 @@ Public Class J_LineS : Inherits BaseShape
         Dim P2 = PointS.Count + If(_Closed, 1, 0)
         Dim P3 As String = ""
         For Each Pt As PointF In PointS
-            P3 &= String.Format(CultureInfo.InvariantCulture, SPt, Pt.X + nx, Pt.Y + ny, Weight)
+            P3 &= String.Format(CultureInfo.InvariantCulture, SPt, Pt.X + nx, Pt.Y + ny)
         Next
 
         If _Closed Then
-            P3 &= String.Format(CultureInfo.InvariantCulture, SPt, PointS(0).X + nx, PointS(0).Y + ny, Weight)
+            P3 &= String.Format(CultureInfo.InvariantCulture, SPt, PointS(0).X + nx, PointS(0).Y + ny)
         End If
         S = String.Format(S, P5, P2, P3, Lay)
         Lisp = S

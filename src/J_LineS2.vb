@@ -33,7 +33,6 @@ Public Class J_LineS2
         MyBase.New()
         Controls = New List(Of BaseShape)()
         If IsArray(p) Then
-            Dim a_Strings(9) As String
             If p.length > 3 Then
                 ' Six values give UBound 5 and (5-1)/2 = 2, so three points. With seven values the
                 ' bound is 2.5, the loop still stops at 2, and the trailing value is ignored.
@@ -166,7 +165,7 @@ Public Class J_LineS2
 
                 ' The dashed overlay here is a fixed 1-pixel width at any zoom. The other overlays
                 ' use half the weight, scaled by zoom.
-                BlackPen = New System.Drawing.Pen(System.Drawing.Color.Black, 1 * 1)
+                BlackPen = New System.Drawing.Pen(System.Drawing.Color.Black, 1)
                 BlackPen.DashStyle = Drawing2D.DashStyle.Custom
                 BlackPen.DashPattern = New Single() {3, 3}
                 Draw2(g, zoom, BlackPen)

@@ -1,6 +1,5 @@
 Imports System.Xml
 
-#Region "()"
 <Serializable()> _
 Public Structure X_Line
     Sub New(pt1 As PointF, pt2 As PointF)
@@ -537,4 +536,3 @@ Public Class J_Line
     End Function
 
 End Class
-#End Region
