@@ -58,7 +58,7 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         End Get
     End Property
 
-    Public Event onSetText(ByVal serder As Object)
+    Public Event onSetText(ByVal sender As Object)
 
 
     ''' <summary>
@@ -305,7 +305,7 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         '------------------------------------------------------------------------------
         Dim x, y As Single
         '------------------------------------------------------------------------------
-        Dim s, BAD, s2, s3 As String
+        Dim s, color, s2, s3 As String
         Dim A As Integer
         ' 360 - ObliqueAngle has the same sine and cosine as -ObliqueAngle, so this equals
         ' CAD_InPoint shifted by (nx, ny).
@@ -316,7 +316,7 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
         s2 = If(TTY = "", "", "(command ""LAYER""""T""""" + TTY + """ """")")
         s3 = If(Lay = "", "", "(command ""LAYER""""S""""" + Lay + """ """")")
         '------------------------------------------------------------------------------
-        BAD = Sharedsub.LispColor(PenColor)
+        color = Sharedsub.LispColor(PenColor)
         ' Placeholders are positional: {3} is Height, {4} the text, {5} the angle in degrees, {6}
         ' and {7} the horizontal and vertical justification codes (DXF 72 and 73, anchored at the
         ' text's point) and {8},{9} the point, so reordering the arguments shifts every one of them.
@@ -326,8 +326,8 @@ Public Class CAD_Text : Inherits CADDraw.BaseShape
             "(command ""text"" ""S"" ""标注"" (list {8},{9}) {3} ""{4}"" ""{5}"") " +
             "(setq Txt_Ent (entget (entlast)))(entmod (subst (cons 72 {6}) (assoc 72 Txt_Ent) (subst (cons 73 {7}) (assoc 73 Txt_Ent) (subst (cons 11 (cdr (assoc 10 Txt_Ent))) (assoc 11 Txt_Ent) Txt_Ent))))"
 
-        Return String.Format(CultureInfo.InvariantCulture, s, s2, s3, BAD, Height, Text, (360 - ObliqueAngle) Mod 360, Format(0), A, x, y)
+        Return String.Format(CultureInfo.InvariantCulture, s, s2, s3, color, Height, Text, (360 - ObliqueAngle) Mod 360, Format(0), A, x, y)
     End Function
 
-    Public Delegate Sub EndDrawText(ByVal serder As Object, ByVal g As Graphics, ByVal zoom As Single)
+    Public Delegate Sub EndDrawText(ByVal sender As Object, ByVal g As Graphics, ByVal zoom As Single)
 End Class

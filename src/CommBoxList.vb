@@ -19,12 +19,12 @@ Public Class CommBoxList
     Protected Overrides Sub OnDrawItem(e As DrawItemEventArgs)
         '绘制条目的背景
         Dim leftPadding As Integer = 3
-        Dim eleft As Integer = e.Bounds.Y
+        Dim itemTop As Integer = e.Bounds.Y
         Dim len As Integer
         len = e.Bounds.Width - 5
         ' Inset 3 pixels left and shrunk by 5 and 2 pixels so the frame stays inside the item
         ' bounds. The image is also stretched to this rectangle.
-        Dim itemBounds As Rectangle = New Rectangle(leftPadding, eleft, len, e.Bounds.Height - 2)
+        Dim itemBounds As Rectangle = New Rectangle(leftPadding, itemTop, len, e.Bounds.Height - 2)
         'create  buffer  
         Dim bufferedGraphicsContext As BufferedGraphicsContext = BufferedGraphicsManager.Current
         ' Drawn off-screen and copied in one step to avoid flicker.

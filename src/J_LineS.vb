@@ -212,31 +212,31 @@ Public Class J_LineS : Inherits BaseShape
                     Draw2(g, zoom, Pn)
                     ' Dash lengths are multiples of pen width, so {3,3} on this 1-pixel pen gives
                     ' 3-pixel dashes over the solid stroke.
-                    Dim Gx As New Pen(Color.Black, 1) : Gx.DashStyle = DashStyle.Custom
-                    Gx.DashPattern = New Single() {3.0F, 3.0F}
-                    Draw2(g, zoom, Gx)
+                    Dim BlackPen As New Pen(Color.Black, 1) : BlackPen.DashStyle = DashStyle.Custom
+                    BlackPen.DashPattern = New Single() {3.0F, 3.0F}
+                    Draw2(g, zoom, BlackPen)
 
                     Pn.Dispose()
-                    Gx.Dispose()
+                    BlackPen.Dispose()
                 Case DisplayMode.Hide_Upper
                     Dim Pn As New Pen(PenColor, Weight * zoom) : Pn.DashStyle = DashStyle.Solid
                     Draw2(g, zoom, Pn)
                     ' Here the dashes scale with the half-weight pen width.
-                    Dim Gx As New Pen(Color.Black, Weight / 2 * zoom) : Gx.DashStyle = DashStyle.Custom
-                    Gx.DashPattern = New Single() {3.0F, 3.0F}
-                    Draw2(g, zoom, Gx)
+                    Dim BlackPen As New Pen(Color.Black, Weight / 2 * zoom) : BlackPen.DashStyle = DashStyle.Custom
+                    BlackPen.DashPattern = New Single() {3.0F, 3.0F}
+                    Draw2(g, zoom, BlackPen)
 
                     Pn.Dispose()
-                    Gx.Dispose()
+                    BlackPen.Dispose()
                 Case DisplayMode.Hide_Lower
                     Dim Pn As New Pen(PenColor, Weight * zoom) : Pn.DashStyle = DashStyle.Solid
                     Draw2(g, zoom, Pn)
-                    Dim Gx As New Pen(Color.Black, Weight / 2 * zoom) : Gx.DashStyle = DashStyle.Custom
-                    Gx.DashPattern = New Single() {3.0F, 3.0F}
-                    Draw2(g, zoom, Gx)
+                    Dim BlackPen As New Pen(Color.Black, Weight / 2 * zoom) : BlackPen.DashStyle = DashStyle.Custom
+                    BlackPen.DashPattern = New Single() {3.0F, 3.0F}
+                    Draw2(g, zoom, BlackPen)
 
                     Pn.Dispose()
-                    Gx.Dispose()
+                    BlackPen.Dispose()
             End Select
         End With
 
@@ -390,18 +390,18 @@ Public Class J_LineS : Inherits BaseShape
         Dim S As String = "(command ""_pline"" {0} ""_c"" {1} {2} ""_c"" {3})"
         Dim SPt As String = "{0},{1} "
 
-        Dim P5 As String = Sharedsub.LispColor(PenColor)
+        Dim color As String = Sharedsub.LispColor(PenColor)
         ' This is the point count plus one for the repeated start point when closed.
-        Dim P2 = PointS.Count + If(_Closed, 1, 0)
-        Dim P3 As String = ""
+        Dim linN = PointS.Count + If(_Closed, 1, 0)
+        Dim Pts As String = ""
         For Each Pt As PointF In PointS
-            P3 &= String.Format(CultureInfo.InvariantCulture, SPt, Pt.X + nx, Pt.Y + ny)
+            Pts &= String.Format(CultureInfo.InvariantCulture, SPt, Pt.X + nx, Pt.Y + ny)
         Next
 
         If _Closed Then
-            P3 &= String.Format(CultureInfo.InvariantCulture, SPt, PointS(0).X + nx, PointS(0).Y + ny)
+            Pts &= String.Format(CultureInfo.InvariantCulture, SPt, PointS(0).X + nx, PointS(0).Y + ny)
         End If
-        S = String.Format(S, P5, P2, P3, Lay)
+        S = String.Format(S, color, linN, Pts, Lay)
         Lisp = S
     End Function
     Public Function Hatch_Lisp(nx As Single, ny As Single) As String

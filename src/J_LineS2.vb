@@ -325,32 +325,32 @@ Public Class J_LineS2
     End Function
     Public Function Lisp(ByVal nx As Single, ByVal ny As Single, Optional ByVal Lay As String = "") As String
         ' Shapes with fewer than two points export an empty string.
-        If controls.Count<=1 then Return ""
+        If Controls.Count <= 1 Then Return ""
         If Lay <> "" Then Lay = "(setq Layer_Name " + Chr(34) + Lay + Chr(34)+")"
         Dim A As String = "(Setvar_4 {0} {1} {3} [#Sung] [#Weig] [#Memo]){2}"
         Dim B As String = "(Pline 2 {0},{1} 0.0 0.0 0.0 {2} j1)"
         Dim color = Sharedsub.LispColor(Me.PenColor)
         ' A closed shape exports one more point, because its first vertex is repeated at the end.
-        Dim linN = controls.Count + If(_Closed, 1, 0)
-        Dim _Wid As String = ""
-        For Each pt As C_PointF In controls
-            _Wid += String.Format(CultureInfo.InvariantCulture, B, pt.X + nx, pt.Y + ny, Me.Weight)
+        Dim linN = Controls.Count + If(_Closed, 1, 0)
+        Dim Plines As String = ""
+        For Each pt As C_PointF In Controls
+            Plines += String.Format(CultureInfo.InvariantCulture, B, pt.X + nx, pt.Y + ny, Me.Weight)
         Next
-        If _Closed then _Wid += String.Format(CultureInfo.InvariantCulture, B, (Me.PointS(0).X + nx), (Me.PointS(0).Y + ny), Me.Weight)
-        A = String.Format(A, color, linn, _Wid, Lay)
+        If _Closed Then Plines += String.Format(CultureInfo.InvariantCulture, B, (Me.PointS(0).X + nx), (Me.PointS(0).Y + ny), Me.Weight)
+        A = String.Format(A, color, linN, Plines, Lay)
         Return A
     End Function
     '普通线段类型创建填充lisp
     Public Function Hatch_Lisp(ByVal nx As Single, ByVal ny As Single) As String
         Dim ret As String = "(COMMAND_S 1 [#hatch] 0 [#Wid] 1)"
         Dim T_loop As String = ""
-        For Each pt As C_PointF In Me.controls
+        For Each pt As C_PointF In Me.Controls
             ' Each vertex becomes " x,y", shifted by nx and ny. The closing point is not repeated
             ' here.
             T_loop &= String.Format(CultureInfo.InvariantCulture, " {0},{1}", pt.X + nx, pt.Y + ny)
         Next
         ret = ret.Replace("[#hatch]", T_loop)
-        ret = ret.Replace("[#Wid]", controls.Count)
+        ret = ret.Replace("[#Wid]", Controls.Count)
         '继续
         ret = ret.Replace("1 0 [#Wid] 1", "0" & " " & CStr(Me.PointS(0).X + nx) & "," & CStr(Me.PointS(0).Y + ny) & " " & "1))")
         Return ret
